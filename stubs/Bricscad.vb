@@ -115,12 +115,12 @@ Public Class Editor
     End Sub
     ' Picks the current space's entities whose bounding box meets the polygon's, given in UCS.
     Public Function SelectCrossingPolygon(polygon As Point3dCollection) As PromptSelectionResult
-        Dim w = polygon.Select(Function(p) p.TransformBy(CurrentUserCoordinateSystem)).ToList()
+        Dim w = Entity.Bounds(polygon.Select(Function(p) p.TransformBy(CurrentUserCoordinateSystem)), 0)
         Dim space = CType(_database.GetObject(_database.CurrentSpaceId), BlockTableRecord)
         Dim ids = space.Cast(Of ObjectId)().Where(
             Function(id)
                 Dim b = CType(_database.GetObject(id), Entity).Box()
-                Return b(0) <= w.Max(Function(p) p.X) AndAlso b(2) >= w.Min(Function(p) p.X) AndAlso b(1) <= w.Max(Function(p) p.Y) AndAlso b(3) >= w.Min(Function(p) p.Y)
+                Return b(0) <= w(2) AndAlso b(2) >= w(0) AndAlso b(1) <= w(3) AndAlso b(3) >= w(1)
             End Function).ToArray()
         Return New PromptSelectionResult With {.Status = If(ids.Length > 0, PromptStatus.OK, PromptStatus.Error), .Value = New SelectionSet(ids)}
     End Function

@@ -7,17 +7,17 @@ Module Host
             CType(Activator.CreateInstance(t), IExtensionApplication).Initialize()
         Next
         Dim methods = types.SelectMany(Function(t) t.GetMethods())
-        Dim line = Console.ReadLine()
+        Dim line = Console.ReadLine()?.Trim()
         While line IsNot Nothing
-            Dim words = line.Trim().Split(" "c)
+            Dim words = line.Split(" "c)
             If words.Length = 3 AndAlso words(0).ToUpper() = "SETVAR" Then Application.SetSystemVariable(words(1), words(2))
             For Each m In methods
                 For Each a In m.GetCustomAttributes(False)
-                    If TypeOf a Is CommandMethodAttribute AndAlso String.Equals(a.GlobalName, line.Trim(), StringComparison.OrdinalIgnoreCase) Then m.Invoke(Nothing, Nothing)
-                    If TypeOf a Is LispFunctionAttribute AndAlso String.Equals("(" & a.GlobalName & ")", line.Trim(), StringComparison.OrdinalIgnoreCase) Then Console.WriteLine(m.Invoke(Nothing, {Nothing}))
+                    If TypeOf a Is CommandMethodAttribute AndAlso String.Equals(a.GlobalName, line, StringComparison.OrdinalIgnoreCase) Then m.Invoke(Nothing, Nothing)
+                    If TypeOf a Is LispFunctionAttribute AndAlso String.Equals("(" & a.GlobalName & ")", line, StringComparison.OrdinalIgnoreCase) Then Console.WriteLine(m.Invoke(Nothing, {Nothing}))
                 Next
             Next
-            line = Console.ReadLine()
+            line = Console.ReadLine()?.Trim()
         End While
     End Sub
 End Module

@@ -225,7 +225,7 @@ Public MustInherit Class Entity
     Public MustOverride Sub TransformBy(m As Matrix3d)
     ' {minX, minY, maxX, maxY}, which crossing selection tests.
     Friend MustOverride Function Box() As Double()
-    Protected Shared Function Bounds(pts As IEnumerable(Of Point3d), pad As Double) As Double()
+    Friend Shared Function Bounds(pts As IEnumerable(Of Point3d), pad As Double) As Double()
         Return {pts.Min(Function(p) p.X) - pad, pts.Min(Function(p) p.Y) - pad, pts.Max(Function(p) p.X) + pad, pts.Max(Function(p) p.Y) + pad}
     End Function
 End Class
