@@ -9,8 +9,7 @@ Imports Teigha.DatabaseServices
 Imports Teigha.Geometry
 Imports FENROTOR_World
 Imports JTBW_AutoCAD
-Imports JTBW_AutoCAD.Commons1
-Imports JTBW_AutoCAD.Commons2
+Imports JTBW_AutoCAD.Commons
 Imports JTBW_AutoCAD.Geometry
 Imports EncodedStrings
 
@@ -82,8 +81,8 @@ Public Class md_Commands
             If res.Status <> PromptStatus.OK Then Return New Teigha.DatabaseServices.TypedValue(Teigha.Runtime.LispDataType.Nil)
             Dim pt2 As Point3d = res.Value
 
-            pt1 = Commons2.ToWCS(pt1)
-            pt2 = Commons2.ToWCS(pt2)
+            pt1 = Commons.ToWCS(pt1)
+            pt2 = Commons.ToWCS(pt2)
             Dim x0 As Double = Math.Min(pt1.X, pt2.X)
             Dim x1 As Double = Math.Max(pt1.X, pt2.X)
             Dim y0 As Double = Math.Min(pt1.Y, pt2.Y)
@@ -118,10 +117,10 @@ Public Class md_Commands
                     Dim sspts As New Point3dCollection
                     ' The crossing polygon is given in UCS, while pts passed to TrimWindow stays
                     ' in WCS.
-                    sspts.Add(Commons2.ToUCS(pt1))
-                    sspts.Add(Commons2.ToUCS(pt2))
-                    sspts.Add(Commons2.ToUCS(pt3))
-                    sspts.Add(Commons2.ToUCS(pt4))
+                    sspts.Add(Commons.ToUCS(pt1))
+                    sspts.Add(Commons.ToUCS(pt2))
+                    sspts.Add(Commons.ToUCS(pt3))
+                    sspts.Add(Commons.ToUCS(pt4))
                     selres = ThisEditor.SelectCrossingPolygon(sspts)
 
                     If selres.Status <> 5100 Then GoTo endsub

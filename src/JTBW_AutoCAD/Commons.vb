@@ -1,6 +1,6 @@
 Namespace JTBW_AutoCAD
-''' <summary>The active document, its editor and database, and new transactions.</summary>
-Public Module Commons1
+''' <summary>The active document, its editor and database, new transactions, and points through the UCS.</summary>
+Public Module Commons
     Public Function ThisDocument() As Document
         Return Bricscad.ApplicationServices.Application.DocumentManager.MdiActiveDocument
     End Function
@@ -14,10 +14,6 @@ Public Module Commons1
     Public Function NewTrans(db As Database) As Transaction
         Return If(db, ThisDatabase()).TransactionManager.StartTransaction()
     End Function
-End Module
-
-''' <summary>Points through the editor's current UCS, and back.</summary>
-Public Module Commons2
     Public Function ToWCS(pt As Point3d) As Point3d
         Return pt.TransformBy(ThisEditor().CurrentUserCoordinateSystem)
     End Function

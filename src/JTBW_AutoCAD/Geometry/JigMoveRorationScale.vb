@@ -5,10 +5,10 @@ Public Class JigMoveRorationScale
     ''' own on the current database. False, with nothing moved, when no point is given.
     ''' </summary>
     Public Shared Function JIGMove(ids As ObjectId(), basePoint As Point3d) As Boolean
-        Dim options As New PromptPointOptions("Destination point: ") With {.UseBasePoint = True, .BasePoint = Commons2.ToUCS(basePoint)}
+        Dim options As New PromptPointOptions("Destination point: ") With {.UseBasePoint = True, .BasePoint = Commons.ToUCS(basePoint)}
         Dim res = ThisEditor().GetPoint(options)
         If res.Status <> PromptStatus.OK Then Return False
-        Dim move = Matrix3d.Displacement(basePoint.GetVectorTo(Commons2.ToWCS(res.Value)))
+        Dim move = Matrix3d.Displacement(basePoint.GetVectorTo(Commons.ToWCS(res.Value)))
         Using trans = NewTrans(Nothing)
             For Each id In ids
                 CType(trans.GetObject(id, Teigha.DatabaseServices.OpenMode.ForWrite), Entity).TransformBy(move)
