@@ -123,7 +123,7 @@ Public Class md_Commands
                     sspts.Add(Commons.ToUCS(pt4))
                     selres = ThisEditor.SelectCrossingPolygon(sspts)
 
-                    If selres.Status <> 5100 Then GoTo endsub
+                    If selres.Status <> PromptStatus.OK Then GoTo endsub
                     sels = selres.Value
                     Dim pts As New List(Of Point3d)
                     pts.AddRange({pt1, pt2, pt3, pt4})
