@@ -76,7 +76,6 @@ Public Class md_Commands
             Dim pt1 As Point3d = res.Value
             Dim entlist As New List(Of Teigha.DatabaseServices.Entity)()
             Dim cornerOptions As Bricscad.EditorInput.PromptCornerOptions = New Bricscad.EditorInput.PromptCornerOptions(StringTable.GetText34(), pt1)
-            pointOptions.AllowNone = True
             res = ed.GetCorner(cornerOptions)
             If res.Status <> PromptStatus.OK Then Return New Teigha.DatabaseServices.TypedValue(Teigha.Runtime.LispDataType.Nil)
             Dim pt2 As Point3d = res.Value
@@ -187,8 +186,7 @@ endsub:
         Dim ids As ObjectId() = Geometry.GeoTrimWindow.TrimWindow_CollectResult(enl, centerWCS, _drawing, centerWCS, My.Settings.CreateBlock, My.Settings.CopyToClipboard, Nothing)
         If Geometry.JigMoveRorationScale.JIGMove(ids, centerWCS) = False Then
             For Each id As ObjectId In ids
-                Dim ent As Teigha.DatabaseServices.Entity = CType(_drawing.Transaction.GetObject(id, OpenMode.ForWrite), Teigha.DatabaseServices.Entity)
-                ent.Erase()
+                _drawing.Transaction.GetObject(id, OpenMode.ForWrite).Erase()
             Next
         End If
     End Sub
